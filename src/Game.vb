@@ -96,7 +96,7 @@ Public Class Game
         SpinTheWheel()
     End Sub
     Private Sub BInfoClick() Handles BInfo.Click
-        System.Diagnostics.Process.Start("https://cards.example/Projects/Cards.html")
+        If Type.GetType("Mono.Runtime") Is Nothing Then System.Diagnostics.Process.Start(HelpUrl) Else System.Diagnostics.Process.Start("xdg-open", HelpUrl)
     End Sub
     Private WithEvents BPF As New ButtonCode With {.Parent = Me, .Size = BigButtonSize, .Image = GameSettings.DrawCoverImage(GameSettings.GameType.Presidents, GameSettings.GameLevel.Friendly, 660, 460)}
     Private WithEvents BP1 As New ButtonCode With {.Parent = Me, .Size = BigButtonSize, .Image = GameSettings.DrawCoverImage(GameSettings.GameType.Presidents, GameSettings.GameLevel.One, 660, 460)}
@@ -474,7 +474,7 @@ Public Class Game
         Dim gl = Await CurrentPlayer.getActiveGames(SelectedGameType, SelectedGameLevel)
         For i = 0 To gl.Count - 1
             Dim Btn As New ButtonCode With {.Parent = Me, .Text = gl(i), .Size = BigButtonSize}
-            AddHandler Btn.Click, Sub() JoinGame(gl(i))
+            AddHandler Btn.Click, Sub() JoinGame(Btn.Text)
             hs.Buttons.Add(Btn)
         Next
     End Sub

@@ -52,7 +52,7 @@ Partial Class Lie
         Me.Controls.Add(Me.Game)
         Me.Name = "President"
         Me.Text = "Presidenten"
-        Me.ResumeLayout(False)
+        Me.ResumeLayout()
 
     End Sub
 

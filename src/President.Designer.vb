@@ -49,7 +49,7 @@ Partial Class President
         Me.Controls.Add(Me.Game)
         Me.Name = "President"
         Me.Text = "Presidenten"
-        Me.ResumeLayout(False)
+        Me.ResumeLayout()
 
     End Sub
 End Class

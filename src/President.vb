@@ -505,7 +505,7 @@ Partial Friend Class President
                 ' makes the play a fault.
                 Dim shitcand(15) As Integer
                 For Each Used In UsedCards
-                    For Each Card In Used
+                    For Each Card As PlayingCard In Used
                         shitcand(Card.Value) += 1
                     Next
                 Next
@@ -568,12 +568,12 @@ Partial Friend Class President
             ' right-aligned from 50 px inside the right edge, with 25 px gaps.
             Dim x = 50 + Location.X
             For i = 0 To Cards1.Count - 1
-                g.DrawImage(Cards1(i).Image, x, Location.Y + (Size.Height - Cards1(i).Image.Height) / 2)
+                g.DrawImage(Cards1(i).Image, x, Location.Y + (Size.Height - Cards1(i).Image.Height) \ 2)
                 x += Cards1(i).Image.Width + 25
             Next
             x = Location.X + Size.Width - 50
             For i = Cards2.Count - 1 To 0 Step -1
-                g.DrawImage(Cards2(i).Image, x - Cards2(i).Image.Width, Location.Y + (Size.Height - Cards2(i).Image.Height) / 2)
+                g.DrawImage(Cards2(i).Image, x - Cards2(i).Image.Width, Location.Y + (Size.Height - Cards2(i).Image.Height) \ 2)
                 x -= Cards2(i).Image.Width + 25
             Next
             g.DrawString("►", f, b, New PointF(Location.X + Size.Width / 2, Location.Y + Size.Height / 2), sfc)

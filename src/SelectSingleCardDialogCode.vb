@@ -37,7 +37,7 @@ Friend Class SelectSingleCardDialogCode
         ' and start 125 px in.
         Dim StartX As Integer = Location.X + (Size.Width - CardStackWidth * (Cards.Count - 1) - 150) / 2
         For c = 0 To Cards.Count - 1
-            g.DrawImage(Cards(c).Image, StartX + CardStackWidth * c, Location.Y + (Size.Height - 220) / 2 - PlayerHandLocY(c))
+            g.DrawImage(Cards(c).Image, StartX + CardStackWidth * c, CSng(Location.Y + (Size.Height - 220) / 2 - PlayerHandLocY(c)))
         Next
     End Sub
 
