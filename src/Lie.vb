@@ -168,7 +168,7 @@ Partial Friend Class Lie
                 Next
                 If ValueCount = 4 Then
                     amount += 4
-                    For Suit = PlayingDeck.CardSuit.Spades To PlayingDeck.CardSuit.Hearts
+                    For Suit = PlayingDeck.CardSuit.Spades To PlayingDeck.CardSuit.Diamonds
                         ' List.Remove matches by Equals, so the card found in AllCards must
                         ' compare equal to the one held in the hand.
                         Game.PlayerHand.Remove(PlayingDeck.AllCards.Find(Function(x) x.Suit = Suit And x.Value = Value))
@@ -328,7 +328,7 @@ Partial Friend Class Lie
                     Next
                     If ValueCount = 4 Then
                         amount += 4
-                        For Suit = PlayingDeck.CardSuit.Spades To PlayingDeck.CardSuit.Hearts
+                        For Suit = PlayingDeck.CardSuit.Spades To PlayingDeck.CardSuit.Diamonds
                             Game.PlayerHand.Remove(PlayingDeck.AllCards.Find(Function(x) x.Suit = Suit And x.Value = Value))
                         Next
                     End If
@@ -491,7 +491,7 @@ Partial Friend Class Lie
                 If Count = 4 Then
                     Dim LobbyPlayer As Integer = LobbyToGame(i)
                     If LobbyPlayer = -1 Then
-                        For Suit = PlayingDeck.CardSuit.Spades To PlayingDeck.CardSuit.Hearts
+                        For Suit = PlayingDeck.CardSuit.Spades To PlayingDeck.CardSuit.Diamonds
                             Game.PlayerHand.Remove(PlayingDeck.AllCards.Find(Function(x) x.Suit = Suit And x.Value = Value))
                         Next
                     Else

@@ -11,17 +11,22 @@ Friend Module Ui
     Private Host As Form
 
     Sub Start()
-        Dim ready As New ManualResetEventSlim
+        Dim ready As New ManualResetEventSlim, failure As Exception = Nothing
         Dim t As New Thread(Sub()
-                                Host = New Form
-                                Dim h = Host.Handle
+                                Try
+                                    Host = New Form
+                                    Dim h = Host.Handle
+                                Catch ex As Exception
+                                    failure = ex
+                                End Try
                                 ready.Set()
-                                Application.Run()
+                                If failure Is Nothing Then Application.Run()
                             End Sub)
         t.SetApartmentState(ApartmentState.STA)
         t.IsBackground = True
         t.Start()
         ready.Wait()
+        If failure IsNot Nothing Then Throw New InvalidOperationException("No display for the forms", failure)
     End Sub
 
     Function Run(Of T)(f As Func(Of T)) As T
@@ -65,6 +70,39 @@ Friend Module Ui
         Dim f = t.GetField(name, Any)
         If f IsNot Nothing Then f.SetValue(target, value) Else t.GetProperty(name, Any).SetValue(target, value)
     End Sub
+
+    ''' <summary>Cards of the deck by short names: "3C" is the three of clubs, "10H", "AS", "JK" a joker.</summary>
+    Function Cards(ParamArray names() As String) As List(Of PlayingCard)
+        Return names.Select(Function(n)
+                                If n = "JK" Then Return PlayingDeck.StandardDeck.First(Function(c) c.Value = PlayingDeck.CardValue.Joker)
+                                Dim value = Array.IndexOf({"A", "2", "3", "4", "5", "6", "7", "8", "9", "10", "J", "Q", "K"}, n.Substring(0, n.Length - 1)) + 1
+                                Dim suit = "SHCDV".IndexOf(n.Last) + 1
+                                Return PlayingDeck.AllCards.Find(Function(c) c.Value = value And c.Suit = suit)
+                            End Function).ToList
+    End Function
+
+    ''' <summary>Lays the plays on the table's stack and asks the game whether the last is a fault.</summary>
+    Function CheckFault(game As Control, plays As String()()) As Boolean
+        Dim table = CType(Member(game, "Game"), CardGame)
+        table.UsedCards.Clear()
+        For Each p In plays
+            table.UsedCards.Add(Cards(p))
+        Next
+        Return CBool(Invoke(game, "CheckFault"))
+    End Function
+
+    ''' <summary>Waits for a stand-in call away from the test's own synchronization context.</summary>
+    Function Ask(Of T)(request As Func(Of Task(Of T))) As T
+        Return Task.Run(request).Result
+    End Function
+
+    ''' <summary>Seats the lobby's players by name; the test's own player is "Tester".</summary>
+    Sub SeatPlayers(ParamArray names() As String)
+        Lobby.Players.Clear()
+        For Each n In names
+            Lobby.Players.Add(If(n = "Tester", Lobby.CurrentPlayer, New Card_Server.Player(n)))
+        Next
+    End Sub
 End Module
 
 ''' <summary>
@@ -72,21 +110,41 @@ End Module
 ''' for this PC on a fresh stand-in folder, and the main form shown and loaded.
 ''' </summary>
 Public Class GameFixture
-    Friend ReadOnly Game As Card.Game
+    Implements IDisposable
+    Friend ReadOnly Main As Game
 
     Public Sub New()
         Environment.SetEnvironmentVariable("CARD_SERVER_DIR", IO.Path.Combine(IO.Path.GetTempPath(), "card-tests-" & Guid.NewGuid.ToString("N")))
-        Call New Card_Server.Player().registerPlayer("Tester", Environment.MachineName).Wait()
+        Ask(Function() New Card_Server.Player().registerPlayer("Tester", Environment.MachineName))
         Start()
-        Game = Run(Function()
-                       Card.GameSettings.ShowDealEffect = False
-                       Card.PlayingDeck.InitCards(2)
-                       Card.ChipDeck.InitChips()
-                       Dim g = Card.My.MyProject.Forms.Game
+        Main = Run(Function()
+                       GameSettings.ShowDealEffect = False
+                       PlayingDeck.InitCards(2)
+                       ChipDeck.InitChips()
+                       Dim g = Global.Card.My.MyProject.Forms.Game
                        g.Show()
                        Return g
                    End Function)
-        WaitFor(Function() Card.Lobby.CurrentPlayer.Name = "Tester" AndAlso Not Game.LoadScreen.Visible)
+        WaitFor(Function() Lobby.CurrentPlayer.Name = "Tester" AndAlso Not Main.LoadScreen.Visible)
+    End Sub
+
+    ''' <summary>Back at the main menu with no lobby and no game, as each test begins.</summary>
+    Friend Sub Reset()
+        Run(Sub()
+                If Main.LobbyC.Visible Then Main.LobbyC.LeaveLobby()
+                Main.President.Visible = False
+                Main.Lie.Visible = False
+                Main.Lie.Game.CloseDialog()
+                Lobby.CurrentPlayer.Name = "Tester"
+                Invoke(Main, "GoToMain")
+            End Sub)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Run(Sub()
+                Main.Close()
+                Application.ExitThread()
+            End Sub)
     End Sub
 End Class
 
