@@ -71,6 +71,7 @@ Public Class PresidentTests
         SeatAndDeal("Dan", "Tester", "Bob", "Cid")
         Dim game = President.Game
         Assert.Equal(-1, Run(Function() game.Turn))
+        Assert.Equal(Run(Function() President.ClientSize), Run(Function() game.Size))
         Run(Sub() game.Refresh())
         Dim x = Run(Function() CInt(Member(game, "phx"))) + 10, y = Run(Function() game.Height) - 100
         Dim middle As New Drawing.Point(Run(Function() game.Width) \ 2, 250)
