@@ -11,10 +11,6 @@ Public Class LieTests
         fixture.Reset()
     End Sub
 
-    Private Function Names(hand As IEnumerable(Of PlayingCard)) As String()
-        Return hand.Select(Function(c) c.Title).OrderBy(Function(t) t).ToArray
-    End Function
-
     <Fact>
     Public Sub DealDropsSetsOfFourAndALieCallSendsTheStackToTheLiar()
         Dim liar As New Card_Server.Player("Liar"), third As New Card_Server.Player("Third"), calls As New List(Of Card_Server.UpdatedValues)
@@ -36,7 +32,7 @@ Public Class LieTests
         liar.DealCards(0, CType(Invoke(GetType(Lobby), "CardsToBytes", order), Byte()))
         WaitFor(Function() Lie.Visible AndAlso Lie.Game.PlayerHand.Count > 0)
         Dim mine = Enumerable.Range(0, 54).Where(Function(i) i Mod 3 = 0 And i > 9).Select(Function(i) order(i))
-        Assert.Equal(Names(mine), Names(Run(Function() Lie.Game.PlayerHand.ToList)))
+        Assert.Equal(Titles(mine), Titles(Run(Function() Lie.Game.PlayerHand.ToList)))
         Assert.Equal(1, Run(Function() Lie.Game.Turn))
 
         ' The liar claims fives and throws a nine with a five.

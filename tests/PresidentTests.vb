@@ -60,7 +60,7 @@ Public Class PresidentTests
         Assert.Equal(0, deal.Dealer)
         ' The host sits at 0, so it holds every fourth card from the fourth on.
         Dim mine = Enumerable.Range(0, 54).Where(Function(i) i Mod 4 = 3).Select(Function(i) order(i))
-        Assert.Equal(mine.Select(Function(c) c.Title).OrderBy(Function(t) t), Run(Function() President.Game.PlayerHand.Select(Function(c) c.Title).OrderBy(Function(t) t).ToList))
+        Assert.Equal(Titles(mine), Titles(Run(Function() President.Game.PlayerHand.ToList)))
         Assert.Equal({14, 14, 13}, Run(Function() President.Game.OtherHands.ToArray))
         Assert.Empty(Ask(Function() guests(0).getActiveGames(0, 0)))
     End Sub

@@ -96,6 +96,11 @@ Friend Module Ui
         Return Task.Run(request).Result
     End Function
 
+    ''' <summary>A hand's card titles in order, so hands compare whichever of two like jokers they hold.</summary>
+    Function Titles(hand As IEnumerable(Of PlayingCard)) As String()
+        Return hand.Select(Function(c) c.Title).OrderBy(Function(t) t).ToArray
+    End Function
+
     ''' <summary>Seats the lobby's players by name; the test's own player is "Tester".</summary>
     Sub SeatPlayers(ParamArray names() As String)
         Lobby.Players.Clear()
