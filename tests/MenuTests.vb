@@ -73,4 +73,15 @@ Public Class MenuTests
         Assert.Contains(Run(Function() CType(Member(Main, "BLie"), ButtonCode)), menu)
         Assert.Equal(4, menu.Count)
     End Sub
+
+    <Fact>
+    Public Sub InfoAndRulesOpensTheHelpPage()
+        Dim folder = IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath, IO.Path.GetRandomFileName)).FullName
+        Dim browser = IO.Path.Combine(folder, "browser"), opened = IO.Path.Combine(folder, "opened")
+        IO.File.WriteAllText(browser, "#!/bin/sh" & vbLf & "echo ""$@"" > '" & opened & "'" & vbLf)
+        Diagnostics.Process.Start("chmod", "+x " & browser).WaitForExit()
+        Environment.SetEnvironmentVariable("BROWSER", browser)
+        Run(Sub() Invoke(Main, "BInfoClick"))
+        WaitFor(Function() IO.File.Exists(opened) AndAlso IO.File.ReadAllText(opened).Trim = GameSettings.HelpUrl)
+    End Sub
 End Class
