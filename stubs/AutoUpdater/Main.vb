@@ -12,13 +12,18 @@ Namespace AutoUpdater
         ''' </summary>
         Public Shared Function CheckUpdate(url As String, version As Integer) As Boolean
             Try
-                Using client As New WebClient
-                    Dim published As Integer
-                    Return Integer.TryParse(client.DownloadString(url).Trim, published) AndAlso published > version
-                End Using
+                Dim published As Integer
+                Return Integer.TryParse(PublishedVersion(url), published) AndAlso published > version
             Catch ex As Exception
                 Return False
             End Try
+        End Function
+
+        ''' <summary>The text published at url, trimmed.</summary>
+        Friend Shared Function PublishedVersion(url As String) As String
+            Using client As New WebClient
+                Return client.DownloadString(url).Trim
+            End Using
         End Function
 
     End Class
