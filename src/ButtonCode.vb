@@ -103,6 +103,7 @@ Friend Class ButtonCode
         mcc += (mcw - mcc) / 7
         mcol = GameSettings.MixColor(BackColor, MouseHoverColor, mcc)
 
+        gp.Dispose()
         gp = PlayingDeck.GetRoundedRectangle(New Drawing.Rectangle(r.X + 1, r.Y + 1, r.Width - 2, r.Height - 2), ca)
 
         Invalidate()

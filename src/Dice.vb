@@ -16,13 +16,14 @@ Module Dice
         DrawDice(g, Value, Size, Location, Rotation, ColorBack, ColorFore)
     End Sub
     Public Sub DrawDice(g As Graphics, Value As Integer, Size As Integer, Location As Point, Rotation As Double, BackColor As Color, ForeColor As Color)
+        Dim state As GraphicsState = g.Save()
         Dim m As Matrix = g.Transform
 
         m.RotateAt(CSng(Rotation), New PointF(Location.X, Location.Y))
         g.Transform = m
         DrawDice(g, Value, Size, Location, BackColor, ForeColor)
-        m.Reset()
-        g.Transform = m
+        m.Dispose()
+        g.Restore(state)
     End Sub
 
     Public Sub DrawDice(g As Graphics, Value As Integer, Size As Integer, Location As Point, BackColor As Color, ForeColor As Color)
@@ -51,6 +52,7 @@ Module Dice
             g.FillEllipse(b, CSng(Location.X - (Size / 2) + EyeSize), CSng(Location.Y - EyeSize), CSng(2 * EyeSize), CSng(2 * EyeSize))
             g.FillEllipse(b, CSng(Location.X + (Size / 2) - 3 * EyeSize), CSng(Location.Y - EyeSize), CSng(2 * EyeSize), CSng(2 * EyeSize))
         End If
+        gp.Dispose()
     End Sub
 
 End Module

@@ -332,6 +332,8 @@ Module GameSettings
                 If vals(i) > lvl Then lvl = vals(i)
 
             Next
+            blb.Dispose()
+            gp.Dispose()
 
             mtx.Reset()
             g.Transform = mtx
@@ -411,6 +413,8 @@ Module GameSettings
 
             g.DrawImage(wheelimg, New PointF(Width / 2, Height / 2))
             g.DrawImage(wheelimg, New PointF(-SpinWheelSize / 3, (Height - SpinWheelSize) / 2))
+            wheelimg.Dispose()
+            rgn.Dispose()
         End Using
 
         Return cvr
@@ -446,6 +450,7 @@ Module GameSettings
 
             Dim wheel As Image = DrawSpinWheel(SpinWheelSize)
             g.DrawImage(wheel, New PointF(Width / 2, Height / 2))
+            wheel.Dispose()
 
             ChipDeck.DrawChipStack(g, ChipDeck.ChipValue.Purple, 6, piv)
 

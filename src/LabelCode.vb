@@ -51,14 +51,14 @@ Class LabelCode
 
     Private itmh As Integer = 35
 
-    Private fcc As Double = 0
+    Private fcc As Double = 1
     Private fcw As Double = 0
     ''' <summary>
     ''' Starts fully opaque. A fade runs only after Visible is assigned.
     ''' </summary>
     Private fcol As Color = ForeColor
 
-    Private mcc As Double = 0
+    Private mcc As Double = 1
     Private mcw As Double = 0
     Private mcol As Color = BackColor
 

@@ -505,9 +505,11 @@ Partial Friend Class Lie
         ' reports no lie.
         WantedCard = PlayingDeck.StandardDeck.Find(Function(x) x.Value = PlayingDeck.CardValue.Joker)
 
-        GameSetTurn(BeginPlayer)
-
+        ' Throwing is enabled before the turn is set, so that GameSetTurn can keep it off until
+        ' the opener has chosen a claim.
         Game.CanThrow = True
+
+        GameSetTurn(BeginPlayer)
 
         PlayersCards.Clear()
         ' Runs only after the local hand is complete and throwing has been enabled again.
@@ -546,7 +548,8 @@ Partial Friend Class Lie
             Game.Action1Enabled = False
             Game.Action2Enabled = True
             Await Task.Delay(GameSettings.TitleShowTime * 1)
-            WinGame(playertriggerwin)
+            ' A lie called during the delay can hand the stack back to another player.
+            If Not Game.OtherHands.Any(Function(x) x > 0) Then WinGame(playertriggerwin)
         ElseIf count = 1 And Game.PlayerHand.Count = 0 Then
             Dim PlayerCount As Integer = Lobby.Players.Count
             ' Same conversion as GameToLobby: the single remaining player finishes last.
@@ -554,7 +557,7 @@ Partial Friend Class Lie
             BeginPlayer = BeginPlayer Mod PlayerCount
             MainGame.ShowNotification(Translate.tr("Waiting for other players..."))
             Await Task.Delay(GameSettings.TitleShowTime * 1.5)
-            WinGame(BeginPlayer)
+            If Game.PlayerHand.Count = 0 And Game.OtherHands.Where(Function(x) x > 0).Count = 1 Then WinGame(BeginPlayer)
         End If
 
         GoNextTurn()

@@ -183,6 +183,7 @@ Module PlayingDeck
 
         End If
 
+        path.Dispose()
         g.Dispose()
         Return bmp
     End Function
@@ -230,6 +231,7 @@ Module PlayingDeck
         path.FillMode = Drawing2D.FillMode.Alternate
         b.Color = CardColor
         g.FillPath(b, path)
+        g.Dispose()
 
         CardBack = bmp
     End Sub

@@ -446,11 +446,9 @@ Partial Friend Class President
 
             If LastJokers.Count > 0 And UsedCards.Last.Count > 1 Then Return True
 
-            ' Game.Turn has already moved past the thrower, so the thrower is taken as the seat
-            ' just before it. A result of -2 wraps to the last other hand, and -1 means the local
-            ' player.
-            Dim Player = Game.Turn - 1
-            If Player = -2 Then Player = Game.OtherHands.Count - 1
+            ' Game.Turn has already moved past the thrower, and past any seats that passed or
+            ' finished, so the thrower is taken from curwinning. -1 means the local player.
+            Dim Player = curwinning
 
             Dim CardsLeft As Integer = Game.PlayerHand.Count
             If Player <> -1 Then CardsLeft = Game.OtherHands(Player)
@@ -705,7 +703,8 @@ Partial Friend Class President
                     ccp(i).Cards2.Add(PlayersCards(result)(0))
                 End If
                 If PrevGameHierarchy(i) = Hierarchy.Civilian AndAlso i = myplayer Then showecdialog = False
-                If PrevGameHierarchy(i) = Hierarchy.VicePresident Then
+                ' Three players have no ViceShit, so the VicePresident keeps their cards.
+                If PrevGameHierarchy(i) = Hierarchy.VicePresident AndAlso PrevGameHierarchy.Contains(Hierarchy.ViceShit) Then
                     Dim result = PrevGameHierarchy.IndexOf(Hierarchy.ViceShit)
                     ccp(i).Cards1.Add(PlayersCards(i)(0))
                     ccp(i).Cards2.Add(PlayersCards(result)(PlayersCards(result).Count - 1))

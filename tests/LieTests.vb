@@ -65,6 +65,45 @@ Public Class LieTests
     End Sub
 
     <Fact>
+    Public Sub TheOpenerClaimsBeforeThrowingAndALieCalledAtTheEndKeepsTheCallerInPlay()
+        ' A claim dialog still due from an earlier deal comes and goes first.
+        Threading.Thread.Sleep(GameSettings.UpdateTime)
+        Dim showTime = GameSettings.TitleShowTime
+        Try
+            GameSettings.TitleShowTime = 300
+            ' From dealer 0 the four of clubs goes to seat 0, this player, who opens.
+            Run(Sub()
+                    Lie.Game.CloseDialog()
+                    SeatPlayers("Tester", "Bob", "Cid")
+                    SetMember(Main, "SelectedGameType", GameSettings.GameType.Lie)
+                    SetMember(Main, "SelectedGameLevel", GameSettings.GameLevel.Friendly)
+                    Invoke(Main, "InitLobbyC")
+                    Invoke(Lie, "Deal", 0, PlayingDeck.StandardDeck.ToList)
+                End Sub)
+            Assert.False(Run(Function() Lie.Game.CanThrow))
+            WaitFor(Function() Member(Lie.Game, "Dialog") IsNot Nothing)
+            Assert.False(Run(Function() Lie.Game.CanThrow))
+
+            ' Bob is out; Cid claims fives and throws his last card, a nine, so only this player
+            ' holds cards. A lie called before the game ends gives Cid the card back.
+            Run(Sub()
+                    Lie.Game.CloseDialog()
+                    Invoke(Lie, "WinGame", 1)
+                    Lie.Game.OtherHands(0) = 0
+                    Lie.Game.OtherHands(1) = 1
+                    Lie.Game.SetTurn(1)
+                    Lobby.ReceiveUpdate(New Card_Server.UpdatedValues With {.Type = Card_Server.UpdatedValues.ValuesTypes.ThrowCards, .cards = CType(Invoke(GetType(Lobby), "CardsToBytes", Cards("5V", "9H")), Byte())})
+                    Invoke(Lie, "Fault")
+                End Sub)
+            WaitFor(Function() Lie.Game.Turn = -1)
+            Assert.Equal({"Tester|-", "Bob|1", "Cid|-"}, Run(Function() Lie.Game.Players.ToArray))
+            Assert.True(Run(Function() Lie.Visible))
+        Finally
+            GameSettings.TitleShowTime = showTime
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub PlacesFollowTheOrderOfFinishingAndTheFirstWins()
         Run(Sub()
                 SeatPlayers("Tester", "Bob", "Cid")

@@ -147,8 +147,17 @@ Public Class PresidentTests
         Assert.True(CheckFault(1, {"JK"}))                    ' a joker does not open
         Assert.False(CheckFault(1, {"8S"}, {"JK"}))
         Assert.True(CheckFault(1, {"8S"}, {"JK", "9D"}))
-        ' The thrower sits just before the turn, here this player: going out on a two is a fault.
-        Run(Sub() President.Game.PlayerHand.Clear())
+        ' Going out on a two is a fault. The thrower is the last one who threw, wherever the turn
+        ' has gone since: Bob, then this player.
+        Run(Sub()
+                SetMember(President, "curwinning", 0)
+                President.Game.OtherHands(0) = 0
+            End Sub)
+        Assert.True(CheckFault(1, {"8S"}, {"9H", "2D"}))
+        Run(Sub()
+                SetMember(President, "curwinning", -1)
+                President.Game.PlayerHand.Clear()
+            End Sub)
         Assert.True(CheckFault(1, {"8S"}, {"9H", "2D"}))
     End Sub
 
