@@ -9,7 +9,7 @@ Partial Class CardGame
     Private Function GetCardByPoint(x As Integer, y As Integer) As Integer
         If y < Height - 25 And y > Height - 220 - 25 Then
             If x > phx And x < phx + phw Then
-                Return Math.Min(Math.Floor((x - phx) / 50), PlayerHand.Count - 1)
+                Return Math.Min(Math.Floor((x - phx) / CardStackWidth), PlayerHand.Count - 1)
             End If
         End If
         Return -1

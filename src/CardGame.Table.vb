@@ -24,30 +24,30 @@ Partial Class CardGame
                 For i = 0 To otherhand.Count - 1
                     For ii = 1 To otherhand.Item(i)
                         Dim p() As Point = {}
-                        ' GetOtherHandLocation only returns Right (1), Down (2) or Left (3).
+                        ' GetOtherHandLocation only returns Right, Down or Left.
                         ' DrawImage maps the image's upper-left, upper-right and lower-left
                         ' corners to the three points, so these arrays turn the back toward the
                         ' table. The start offset centres the fan: 4 cards span from 112.5 px
                         ' before the seat to 112.5 px after it.
-                        If OtherHandPos(i)(2) = 2 Then
+                        If OtherHandPos(i)(2) = Orientation.Down Then
                             p = {
-                                            New Point((OtherHandPos(i)(0) - (150 + (otherhand(i) + 1) * 25) / 2) + ii * 25 + 150, OtherHandPos(i)(1) + 110),
-                                            New Point((OtherHandPos(i)(0) - (150 + (otherhand(i) + 1) * 25) / 2) + ii * 25, OtherHandPos(i)(1) + 110),
-                                            New Point((OtherHandPos(i)(0) - (150 + (otherhand(i) + 1) * 25) / 2) + ii * 25 + 150, OtherHandPos(i)(1) - 110)
+                                            New Point((OtherHandPos(i)(0) - (150 + (otherhand(i) + 1) * CardStackWidthOther) / 2) + ii * CardStackWidthOther + 150, OtherHandPos(i)(1) + 110),
+                                            New Point((OtherHandPos(i)(0) - (150 + (otherhand(i) + 1) * CardStackWidthOther) / 2) + ii * CardStackWidthOther, OtherHandPos(i)(1) + 110),
+                                            New Point((OtherHandPos(i)(0) - (150 + (otherhand(i) + 1) * CardStackWidthOther) / 2) + ii * CardStackWidthOther + 150, OtherHandPos(i)(1) - 110)
                                             }
                         End If
-                        If OtherHandPos(i)(2) = 1 Then
+                        If OtherHandPos(i)(2) = Orientation.Right Then
                             p = {
-                                            New Point(OtherHandPos(i)(0) + 110, (OtherHandPos(i)(1) - (150 + (otherhand(i) + 1) * 25) / 2) + ii * 25),
-                                            New Point(OtherHandPos(i)(0) + 110, (OtherHandPos(i)(1) - (150 + (otherhand(i) + 1) * 25) / 2) + ii * 25 + 150),
-                                            New Point(OtherHandPos(i)(0) - 110, (OtherHandPos(i)(1) - (150 + (otherhand(i) + 1) * 25) / 2) + ii * 25)
+                                            New Point(OtherHandPos(i)(0) + 110, (OtherHandPos(i)(1) - (150 + (otherhand(i) + 1) * CardStackWidthOther) / 2) + ii * CardStackWidthOther),
+                                            New Point(OtherHandPos(i)(0) + 110, (OtherHandPos(i)(1) - (150 + (otherhand(i) + 1) * CardStackWidthOther) / 2) + ii * CardStackWidthOther + 150),
+                                            New Point(OtherHandPos(i)(0) - 110, (OtherHandPos(i)(1) - (150 + (otherhand(i) + 1) * CardStackWidthOther) / 2) + ii * CardStackWidthOther)
                                             }
                         End If
-                        If OtherHandPos(i)(2) = 3 Then
+                        If OtherHandPos(i)(2) = Orientation.Left Then
                             p = {
-                                            New Point(OtherHandPos(i)(0) - 110, (OtherHandPos(i)(1) - (150 + (otherhand(i) + 1) * 25) / 2) + ii * 25 + 150),
-                                            New Point(OtherHandPos(i)(0) - 110, (OtherHandPos(i)(1) - (150 + (otherhand(i) + 1) * 25) / 2) + ii * 25),
-                                            New Point(OtherHandPos(i)(0) + 110, (OtherHandPos(i)(1) - (150 + (otherhand(i) + 1) * 25) / 2) + ii * 25 + 150)
+                                            New Point(OtherHandPos(i)(0) - 110, (OtherHandPos(i)(1) - (150 + (otherhand(i) + 1) * CardStackWidthOther) / 2) + ii * CardStackWidthOther + 150),
+                                            New Point(OtherHandPos(i)(0) - 110, (OtherHandPos(i)(1) - (150 + (otherhand(i) + 1) * CardStackWidthOther) / 2) + ii * CardStackWidthOther),
+                                            New Point(OtherHandPos(i)(0) + 110, (OtherHandPos(i)(1) - (150 + (otherhand(i) + 1) * CardStackWidthOther) / 2) + ii * CardStackWidthOther + 150)
                                             }
                         End If
                         e.Graphics.DrawImage(CardBackImage, p)
@@ -62,7 +62,7 @@ Partial Class CardGame
                     For i = 0 To OtherPlayers.Count - 1
                         tr.Reset()
                         e.Graphics.Transform = tr
-                        If OtherHandPos(i)(2) = 1 Then
+                        If OtherHandPos(i)(2) = Orientation.Right Then
                             ' CardOtherY is negative, so the name lands 127 px inward of the seat.
                             ' A left seat at x = -37 gets its name at x = 90.
                             Dim cp As New PointF(OtherHandPos(i)(0) - CardOtherY - 20, OtherHandPos(i)(1))
@@ -70,13 +70,13 @@ Partial Class CardGame
                             e.Graphics.Transform = tr
                             e.Graphics.DrawString(OtherPlayers(i), fn, b, cp, sf)
                         End If
-                        If OtherHandPos(i)(2) = 3 Then
+                        If OtherHandPos(i)(2) = Orientation.Left Then
                             Dim cp As New PointF(OtherHandPos(i)(0) + CardOtherY + 20, OtherHandPos(i)(1))
                             tr.RotateAt(90, cp)
                             e.Graphics.Transform = tr
                             e.Graphics.DrawString(OtherPlayers(i), fn, b, cp, sf)
                         End If
-                        If OtherHandPos(i)(2) = 2 Then
+                        If OtherHandPos(i)(2) = Orientation.Down Then
                             e.Graphics.DrawString(OtherPlayers(i), fn, b, New PointF(OtherHandPos(i)(0), OtherHandPos(i)(1) - CardOtherY - 20), sf)
                         End If
                     Next
@@ -94,11 +94,11 @@ Partial Class CardGame
                         Dim Cards As List(Of PlayingCard) = UsedCards.Item(i)
                         tr.Reset()
                         ' Cards within one play fan 25 degrees apart, centred on the play's angle.
-                        tr.RotateAt(-Cards.Count * 25 / 2 + lr, cp)
+                        tr.RotateAt(-Cards.Count * CardGroupAngle / 2 + lr, cp)
                         For Each cs As PlayingCard In Cards
                             e.Graphics.Transform = tr
                             e.Graphics.DrawImage(If(StackVisible, cs.Image, CardBackImage), New Point(cp.X - 75, cp.Y - 110))
-                            tr.RotateAt(25, cp)
+                            tr.RotateAt(CardGroupAngle, cp)
                         Next
                         lr += 112.5
                     Next
@@ -123,9 +123,9 @@ Partial Class CardGame
                 If ct <> -1 Then
                     b.Color = Color.White
                     ' Arrows sit 159 px inward of the seat, 32 px past the name.
-                    If OtherHandPos(ct)(2) = 2 Then e.Graphics.DrawString("▲", fp, b, New PointF(OtherHandPos(ct)(0), OtherHandPos(ct)(1) - CardOtherY + CardTurnPointDist), sf)
-                    If OtherHandPos(ct)(2) = 1 Then e.Graphics.DrawString("◄", fp, b, New PointF(OtherHandPos(ct)(0) - CardOtherY + CardTurnPointDist, OtherHandPos(ct)(1)), sf)
-                    If OtherHandPos(ct)(2) = 3 Then e.Graphics.DrawString("►", fp, b, New PointF(OtherHandPos(ct)(0) + CardOtherY - CardTurnPointDist, OtherHandPos(ct)(1)), sf)
+                    If OtherHandPos(ct)(2) = Orientation.Down Then e.Graphics.DrawString("▲", fp, b, New PointF(OtherHandPos(ct)(0), OtherHandPos(ct)(1) - CardOtherY + CardTurnPointDist), sf)
+                    If OtherHandPos(ct)(2) = Orientation.Right Then e.Graphics.DrawString("◄", fp, b, New PointF(OtherHandPos(ct)(0) - CardOtherY + CardTurnPointDist, OtherHandPos(ct)(1)), sf)
+                    If OtherHandPos(ct)(2) = Orientation.Left Then e.Graphics.DrawString("►", fp, b, New PointF(OtherHandPos(ct)(0) + CardOtherY - CardTurnPointDist, OtherHandPos(ct)(1)), sf)
                 End If
 
                 If deall.Count > 0 Then
@@ -280,8 +280,7 @@ Partial Class CardGame
         Return {Width / 2, 0, Orientation.Down}
     End Function
     ''' <summary>
-    ''' Values are stored in Integer arrays and compared as 1, 2 and 3 in OnPaint and DealCard, so
-    ''' the order must stay.
+    ''' Values are stored in the Integer arrays of OtherHandPos.
     ''' </summary>
     Private Enum Orientation As Byte
         Up
@@ -408,15 +407,15 @@ Partial Class CardGame
         Else
             d.WX = OtherHandPos(Player)(0) / Width
             d.WY = OtherHandPos(Player)(1) / Height
-            If OtherHandPos(Player)(2) = 1 Then
+            If OtherHandPos(Player)(2) = Orientation.Right Then
                 d.CA = 45
                 d.WA = 90
             End If
-            If OtherHandPos(Player)(2) = 2 Then
+            If OtherHandPos(Player)(2) = Orientation.Down Then
                 d.CA = 135
                 d.WA = 180
             End If
-            If OtherHandPos(Player)(2) = 3 Then
+            If OtherHandPos(Player)(2) = Orientation.Left Then
                 d.CA = 225
                 d.WA = 270
             End If

@@ -115,7 +115,7 @@ Module ChipDeck
         Dim colblack As Color = Color.Black
 
         If mixcolor.GetBrightness < 0.55 Then colblack = Color.White
-        Dim rv As New Bitmap(150, 150)
+        Dim rv As New Bitmap(ChipSize, ChipSize)
 
         p.DashStyle = DashStyle.Solid
 

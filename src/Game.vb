@@ -382,7 +382,7 @@ Public Class Game
     Private Async Sub Game_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         President.MainGame = Me
         Lie.MainGame = Me
-        LoadScreen.BackColor = GameSettings.GetSurfaceColor(-2)
+        LoadScreen.BackColor = GameSettings.GetSurfaceColor(GameSettings.GameLevel.Menu)
         LoadScreen.Image = GameSettings.DrawLoadScreen(1600, 1250)
         President.Visible = False
         Lie.Visible = False

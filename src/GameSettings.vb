@@ -159,7 +159,7 @@ Module GameSettings
                     ' centres only a 150×220 image.
                     g.DrawImage(c.Image, New Point(piv.X - 75, piv.Y - 110))
 
-                    mtx.RotateAt(25, piv)
+                    mtx.RotateAt(CardGroupAngle, piv)
                 Next
 
                 ' Resetting here keeps the curved suit text and the bottom labels unrotated.
@@ -185,7 +185,7 @@ Module GameSettings
                     g.Transform = mtx
                     g.DrawImage(PlayingDeck.CardBack, New Point(piv.X - 75, piv.Y - 110))
 
-                    mtx.RotateAt(25, piv)
+                    mtx.RotateAt(CardGroupAngle, piv)
                 Next
 
                 mtx.Reset()
@@ -242,8 +242,7 @@ Module GameSettings
             g.SmoothingMode = SmoothingMode.HighQuality
 
             Dim gp As GraphicsPath = GetRoundedRectangle(New Rectangle(0, 0, Width, Height), 5)
-            ' -1 is Cover's green.
-            b.Color = GetSurfaceColor(-1)
+            b.Color = GetSurfaceColor(GameLevel.Cover)
 
             g.FillPath(b, gp)
 
