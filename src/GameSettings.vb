@@ -197,7 +197,7 @@ Module GameSettings
 
             ' Cover tiles show no bet line.
             If Not Level = GameLevel.Cover Then
-                g.DrawString(tr("Bet") & ": " & CStr(GetBet(Level)) & MoneyUnit, f, b, Width - 5, Height - 5, sfr)
+                g.DrawString(tr("Bet") & ": " & GetBet(Level) & MoneyUnit, f, b, Width - 5, Height - 5, sfr)
             End If
             g.DrawString(PlayerCountMin(Type) & "-" & PlayerCountMax(Type) & " " & tr("players"), f, b, 5, Height - 5, sfl)
 
@@ -254,10 +254,9 @@ Module GameSettings
                 Dim sz As Integer = 100
 
                 Dice.DrawDice(g, 3, sz, New Point(Width / 4, Height * 2 / 3))
-                ' These angles work out to 90°, -90° and, below, 45°.
-                Dice.DrawDice(g, 6, sz, New Point(Width / 2, Height * 2 / 3), 180 - 90)
-                Dice.DrawDice(g, 2, sz, New Point(Width / 5 * 4, Height * 2 / 3), -180 + 90)
-                Dice.DrawDice(g, 5, sz, New Point((Width / 4 + Width / 2) / 2, Height / 3 + 75), 180 / 4)
+                Dice.DrawDice(g, 6, sz, New Point(Width / 2, Height * 2 / 3), 90)
+                Dice.DrawDice(g, 2, sz, New Point(Width / 5 * 4, Height * 2 / 3), -90)
+                Dice.DrawDice(g, 5, sz, New Point((Width / 4 + Width / 2) / 2, Height / 3 + 75), 45)
             Else
                 g.DrawString(tr("Custom lobby"), f, b, Width / 2, 5, sf)
 
@@ -289,7 +288,6 @@ Module GameSettings
             ' character, so lines split on CR alone and each later item keeps a leading LF. That
             ' is why each value is trimmed further down.
             Dim vals() As String = My.Resources.cvs.Split(vbCrLf)
-            Dim a As Double = (Math.PI * Size) / vals.Count
             Dim a2 As Double = 180 / vals.Count
             ' This is the chip edge: the circumference per segment divided by 1.5. For Size 500
             ' and 8 values, 1570.8/8/1.5 ≈ 130 px.

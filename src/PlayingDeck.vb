@@ -263,25 +263,25 @@ Module PlayingDeck
         path.AddLine(r.Left + d, r.Top, r.Right - d - 1, r.Top)
         'top  right corner 
         If radius > 0 Then
-            path.AddArc(Rectangle.FromLTRB(r.Right - d - 1, r.Top, r.Right - 1, r.Top + d), CSng(-90.0F), CSng(90.0F))
+            path.AddArc(Rectangle.FromLTRB(r.Right - d - 1, r.Top, r.Right - 1, r.Top + d), -90.0F, 90.0F)
         End If
         'right
         path.AddLine(r.Right - 1, r.Top + d, r.Right - 1, r.Bottom - d - 1)
         'bottom right 
         If radius > 0 Then
-            path.AddArc(Rectangle.FromLTRB(r.Right - d - 1, r.Bottom - d - 1, r.Right - 1, r.Bottom - 1), CSng(0.0F), CSng(90.0F))
+            path.AddArc(Rectangle.FromLTRB(r.Right - d - 1, r.Bottom - d - 1, r.Right - 1, r.Bottom - 1), 0.0F, 90.0F)
         End If
         'bottom
         path.AddLine(r.Right - d - 1, r.Bottom - 1, r.Left + d, r.Bottom - 1)
         'bottom left
         If radius > 0 Then
-            path.AddArc(Rectangle.FromLTRB(r.Left, r.Bottom - d - 1, r.Left + d, r.Bottom - 1), CSng(90.0F), CSng(90.0F))
+            path.AddArc(Rectangle.FromLTRB(r.Left, r.Bottom - d - 1, r.Left + d, r.Bottom - 1), 90.0F, 90.0F)
         End If
         'left
         path.AddLine(r.Left, r.Bottom - d - 1, r.Left, r.Top + d)
         'top left
         If radius > 0 Then
-            path.AddArc(Rectangle.FromLTRB(r.Left, r.Top, r.Left + d, r.Top + d), CSng(180.0F), CSng(90.0F))
+            path.AddArc(Rectangle.FromLTRB(r.Left, r.Top, r.Left + d, r.Top + d), 180.0F, 90.0F)
         End If
         path.CloseFigure()
 

@@ -417,7 +417,7 @@ Partial Friend Class President
                     For j = UsedCards(i).Count - 1 To 0 Step -1
                         totalfoundbegin += 1
                         Totalcall = 1
-                        If CByte(UsedCards(i)(j).Suit) Mod 2 = 0 Then Totalcall = 2
+                        If UsedCards(i)(j).Suit Mod 2 = 0 Then Totalcall = 2
                         cards.Add(Totalcall)
                         If totalfoundbegin = MaxC Then Exit For
                     Next
@@ -681,7 +681,7 @@ Partial Friend Class President
                 ' strongest cards and index 0 the weakest. UltraShit gives its three strongest
                 ' cards and receives the President's three weakest; the President branch below
                 ' does the mirror half.
-                If CByte(PrevGameHierarchy(i)) = Hierarchy.UltraShit Then
+                If PrevGameHierarchy(i) = Hierarchy.UltraShit Then
                     Dim result = PrevGameHierarchy.IndexOf(Hierarchy.President)
                     ccp(i).Cards1.Add(PlayersCards(i)(PlayersCards(i).Count - 1))
                     ccp(i).Cards1.Add(PlayersCards(i)(PlayersCards(i).Count - 2))
