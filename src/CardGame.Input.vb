@@ -91,26 +91,26 @@ Partial Class CardGame
 
                 If midr.Contains(e.Location) Then
                     'CardThrow!
-                    Dim ct As New List(Of PlayingCard)
+                    Dim thrown As New List(Of PlayingCard)
                     ' Cards are collected in selection order before any are removed, because each
                     ' Remove rebuilds the hand and clears SelectedHand.
                     For a = 1 To SelectedHand.Count
                         For i = 0 To SelectedHand.Count - 1
                             If SelectedHand(i) = a Then
-                                ct.Add(playhand.Item(i))
+                                thrown.Add(playhand.Item(i))
                             End If
                         Next
                     Next
                     ' A drag with nothing selected throws nothing.
-                    If ct.Count > 0 Then
-                        used.Add(ct)
-                        For Each i In ct
+                    If thrown.Count > 0 Then
+                        used.Add(thrown)
+                        For Each i In thrown
                             playhand.Remove(i)
                         Next
                         If AutoNextTurn Then
                             NextTurn()
                         End If
-                        RaiseEvent CardsThrowed(ct)
+                        RaiseEvent CardsThrowed(thrown)
                     End If
                 End If
             End If

@@ -54,26 +54,26 @@ Partial Class CardGame
                     Next
                 Next
                 b.Color = Color.White
-                ' Graphics.Transform returns a copy, so every change to tr has to be assigned back
+                ' Graphics.Transform returns a copy, so every change to mtx has to be assigned back
                 ' before drawing.
-                Dim tr = e.Graphics.Transform
+                Dim mtx = e.Graphics.Transform
                 ' Names are skipped unless every seat has one, which keeps the indexes aligned.
                 If OtherPlayers.Count = OtherHandPos.Count Then
                     For i = 0 To OtherPlayers.Count - 1
-                        tr.Reset()
-                        e.Graphics.Transform = tr
+                        mtx.Reset()
+                        e.Graphics.Transform = mtx
                         If OtherHandPos(i)(2) = Orientation.Right Then
                             ' CardOtherY is negative, so the name lands 127 px inward of the seat.
                             ' A left seat at x = -37 gets its name at x = 90.
                             Dim cp As New PointF(OtherHandPos(i)(0) - CardOtherY - 20, OtherHandPos(i)(1))
-                            tr.RotateAt(-90, cp)
-                            e.Graphics.Transform = tr
+                            mtx.RotateAt(-90, cp)
+                            e.Graphics.Transform = mtx
                             e.Graphics.DrawString(OtherPlayers(i), fn, b, cp, sf)
                         End If
                         If OtherHandPos(i)(2) = Orientation.Left Then
                             Dim cp As New PointF(OtherHandPos(i)(0) + CardOtherY + 20, OtherHandPos(i)(1))
-                            tr.RotateAt(90, cp)
-                            e.Graphics.Transform = tr
+                            mtx.RotateAt(90, cp)
+                            e.Graphics.Transform = mtx
                             e.Graphics.DrawString(OtherPlayers(i), fn, b, cp, sf)
                         End If
                         If OtherHandPos(i)(2) = Orientation.Down Then
@@ -81,8 +81,8 @@ Partial Class CardGame
                         End If
                     Next
                 End If
-                tr.Reset()
-                e.Graphics.Transform = tr
+                mtx.Reset()
+                e.Graphics.Transform = mtx
                 If UsedCards.Count > 0 Then
                     Dim cp As New Point(Width / 2, Height / 2)
                     ' Only the last eight plays are drawn. Each play is turned about 112.5 degrees
@@ -92,18 +92,18 @@ Partial Class CardGame
                     Dim lr As Integer = Math.Max(0, UsedCards.Count - 8) * 4.5 * 25
                     For i = Math.Max(0, UsedCards.Count - 8) To UsedCards.Count - 1
                         Dim Cards As List(Of PlayingCard) = UsedCards.Item(i)
-                        tr.Reset()
+                        mtx.Reset()
                         ' Cards within one play fan 25 degrees apart, centred on the play's angle.
-                        tr.RotateAt(-Cards.Count * CardGroupAngle / 2 + lr, cp)
+                        mtx.RotateAt(-Cards.Count * CardGroupAngle / 2 + lr, cp)
                         For Each cs As PlayingCard In Cards
-                            e.Graphics.Transform = tr
+                            e.Graphics.Transform = mtx
                             e.Graphics.DrawImage(If(StackVisible, cs.Image, CardBackImage), New Point(cp.X - 75, cp.Y - 110))
-                            tr.RotateAt(CardGroupAngle, cp)
+                            mtx.RotateAt(CardGroupAngle, cp)
                         Next
                         lr += 112.5
                     Next
-                    tr.Reset()
-                    e.Graphics.Transform = tr
+                    mtx.Reset()
+                    e.Graphics.Transform = mtx
                 End If
                 If LastVisible Then
                     ' The last play is drawn leftwards from lcp at 100 x 147, 117 px apart.
@@ -130,18 +130,18 @@ Partial Class CardGame
 
                 If deall.Count > 0 Then
                     For Each d In deall
-                        tr.Reset()
+                        mtx.Reset()
                         ' Deal positions are fractions of the control size, so a resize mid-flight
                         ' keeps the card on its path. After rotating about that point, the back is
                         ' shifted by -75, -110 to centre it.
                         Dim o As New PointF(d.CX * Width, d.CY * Height)
-                        tr.RotateAt(d.CA, o)
+                        mtx.RotateAt(d.CA, o)
                         o += New Point(-75, -110)
-                        e.Graphics.Transform = tr
+                        e.Graphics.Transform = mtx
                         e.Graphics.DrawImage(CardBackImage, o)
                     Next
-                    tr.Reset()
-                    e.Graphics.Transform = tr
+                    mtx.Reset()
+                    e.Graphics.Transform = mtx
                 End If
 
 
