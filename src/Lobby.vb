@@ -42,7 +42,6 @@ Module Lobby
     End Sub
 
     Public Sub DealCards(Cards As List(Of PlayingCard), Dealer As Integer)
-        Dim PlayerPos = Players.FindIndex(Function(x) x.Name = CurrentPlayer.Name)
         CurrentPlayer.DealCards(Dealer, CardsToBytes(Cards))
 
         ' This keeps the caller's list itself, so later changes to it show here too.
@@ -57,7 +56,7 @@ Module Lobby
         CurrentPlayer.Pass(0)
     End Sub
 
-    Public Sub FoundFault(PlayerIndex As String)
+    Public Sub FoundFault(PlayerName As String)
         CurrentPlayer.Fault()
     End Sub
 
