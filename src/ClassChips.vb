@@ -47,7 +47,7 @@ Module ChipDeck
             Dim p As New Chip
             p.Value = v
             p.Image = DrawChip(v)
-            p.Image3D = DrawImageToCilinder(p.Image, ChipSize, ChipHeight3D, ChipThickness, GameSettings.MixColor(GetChipColor(v), Color.Black, 0.15))
+            p.Image3D = DrawImageToCylinder(p.Image, ChipSize, ChipHeight3D, ChipThickness, GameSettings.MixColor(GetChipColor(v), Color.Black, 0.15))
             p.Image3DSmall = ResizeBitmap(CType(p.Image3D, Bitmap), ChipSizeSmall, ChipSize3DSmall)
 
             Chips.Add(p)
@@ -178,8 +178,8 @@ Module ChipDeck
 
                 rotateMatrix.Translate(center.X + characterX, center.Y + characterY)
 
-                Dim radinasToDegrees As Single = currentRadians * 180.0F / CSng(Math.PI)
-                Dim rotation As Single = radinasToDegrees - 180
+                Dim radiansToDegrees As Single = currentRadians * 180.0F / CSng(Math.PI)
+                Dim rotation As Single = radiansToDegrees - 180
 
                 rotateMatrix.Rotate(rotation)
                 rotateMatrix.Translate(-boundingBox.Width / 2.0F, -textHeight)
@@ -205,7 +205,7 @@ Module ChipDeck
         Return rv
     End Function
 
-    Private Function DrawImageToCilinder(ByRef Image As Image, Width As Integer, Height As Integer, ThickNess As Integer, Color As Color) As Image
+    Private Function DrawImageToCylinder(ByRef Image As Image, Width As Integer, Height As Integer, ThickNess As Integer, Color As Color) As Image
 
         Dim rv As New Bitmap(Width, Height)
 

@@ -38,7 +38,7 @@ Module PlayingDeck
 #End Region
 
 
-#Region "Stadandard Deck and Cards"
+#Region "Standard Deck and Cards"
 
     Public AllCards As New List(Of PlayingCard)
     Public StandardDeck As New List(Of PlayingCard)
