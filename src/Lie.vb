@@ -239,8 +239,7 @@ Partial Friend Class Lie
             End If
         End While
 
-        Dim nexgame As Integer = LobbyToGame([next])
-        GameSetTurn(nexgame)
+        GameSetTurn(LobbyToGame([next]))
     End Function
     Private Function LobbyToGame(k As Integer) As Integer
         Dim count As Integer = Lobby.Players.Count
@@ -289,25 +288,20 @@ Partial Friend Class Lie
         If GameSettings.PlaySounds Then PlayWinnerSound(max)
 
         'test if everybody has finished...
-        Dim NobodeLeft As Boolean = True
+        Dim NobodyLeft As Boolean = True
         For i = 0 To GameFinish.Count - 1
             If GameFinish(i) = -1 Then
-                NobodeLeft = False
+                NobodyLeft = False
             End If
         Next
 
         ' EndGame reports the player holding place 1.
-        If NobodeLeft Then
+        If NobodyLeft Then
             Me.Visible = False
             RaiseEvent EndGame(Lobby.Players(GameFinish.IndexOf(1)))
         End If
     End Sub
     Private Sub UpdateHierarchy()
-        Dim finishedcount As Integer = 0
-        For i = 0 To GameFinish.Count - 1
-            If GameFinish(i) > 0 Then finishedcount += 1
-        Next
-
         For i = 0 To Lobby.Players.Count - 1
             Game.Players(i) = Lobby.Players(i).Name & "|" & If(GameFinish(i) > 0, GameFinish(i), "-")
         Next
@@ -437,15 +431,15 @@ Partial Friend Class Lie
         ' Card t goes to lobby player (t + Dealer + 1) Mod PlayerCount, so this is the residue of
         ' t whose cards land with this client. With 4 players, dealer 1 and the client at lobby 0:
         ' (4-1+0-1) Mod 4 = 2, and card 2 goes to (2+1+1) Mod 4 = 0.
-        Dim CurrentPlayer As Integer = (PlayerCount - Dealer + CurrentClientPos - 1) Mod PlayerCount
-        If CurrentPlayer < 0 Then CurrentPlayer += PlayerCount
+        Dim LocalSlot As Integer = (PlayerCount - Dealer + CurrentClientPos - 1) Mod PlayerCount
+        If LocalSlot < 0 Then LocalSlot += PlayerCount
 
         Dim animationTime As Integer = 250
 
         Dim BeginPlayer As Integer = -1
         For t = 0 To Cards.Count - 1
             PlayersCards((t + Dealer + 1) Mod PlayerCount).Add(Cards(t))
-            If t Mod PlayerCount = CurrentPlayer Then
+            If t Mod PlayerCount = LocalSlot Then
                 If GameSettings.ShowDealEffect Then
                     Game.DealCard(-1)
 
@@ -489,13 +483,13 @@ Partial Friend Class Lie
                 Next
 
                 If Count = 4 Then
-                    Dim LobbyPlayer As Integer = LobbyToGame(i)
-                    If LobbyPlayer = -1 Then
+                    Dim GamePlayer As Integer = LobbyToGame(i)
+                    If GamePlayer = -1 Then
                         For Suit = PlayingDeck.CardSuit.Spades To PlayingDeck.CardSuit.Diamonds
                             Game.PlayerHand.Remove(PlayingDeck.AllCards.Find(Function(x) x.Suit = Suit And x.Value = Value))
                         Next
                     Else
-                        Game.OtherHands(LobbyPlayer) -= 4
+                        Game.OtherHands(GamePlayer) -= 4
                     End If
                 End If
             Next
@@ -547,7 +541,7 @@ Partial Friend Class Lie
             Game.ShowTitle(GameSettings.TitleShowTime)
             Game.Action1Enabled = False
             Game.Action2Enabled = True
-            Await Task.Delay(GameSettings.TitleShowTime * 1)
+            Await Task.Delay(GameSettings.TitleShowTime)
             ' A lie called during the delay can hand the stack back to another player.
             If Not Game.OtherHands.Any(Function(x) x > 0) Then WinGame(playertriggerwin)
         ElseIf count = 1 And Game.PlayerHand.Count = 0 Then

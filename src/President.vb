@@ -234,8 +234,7 @@ Partial Friend Class President
                     Return NextPlayerTurn
                 End If
             End While
-            Dim vn = LobbyToGame(NextPlayerTurn)
-            GameSetTurn(vn)
+            GameSetTurn(LobbyToGame(NextPlayerTurn))
         End If
     End Function
 
@@ -351,10 +350,6 @@ Partial Friend Class President
     End Sub
 
     Private Sub UpdateHierarchy()
-        Dim fincount As Integer = 0
-        For i = 0 To GameFinish.Count - 1
-            If GameFinish(i) > 0 Then fincount += 1
-        Next
         ' Sort key is fault points times 10 plus finish place, with 9 for a player still in. For
         ' example, first out with no faults gives 1, still playing gives 9, one fault while
         ' playing gives 19, and one fault after finishing (place reset to 0) gives 10. Any fault
@@ -507,7 +502,7 @@ Partial Friend Class President
                         shitcand(Card.Value) += 1
                     Next
                 Next
-                For i As PlayingDeck.CardValue = PlayingDeck.CardValue.Ace To 13
+                For i As PlayingDeck.CardValue = PlayingDeck.CardValue.Ace To PlayingDeck.CardValue.King
                     If i <> PlayingDeck.CardValue.Two And i <> PlayingDeck.CardValue.Joker And shitcand(i) >= 4 Then
                         Return True
                     End If
@@ -625,20 +620,20 @@ Partial Friend Class President
         Dim pc As Integer = Lobby.Players.Count
         Dim myplayer As Integer = Lobby.Players.FindIndex(Function(x) x.Name = Lobby.CurrentPlayer.Name)
         ' Lobby player (i + Dealer + 1) Mod pc receives card i, so the local player gets every
-        ' card whose i Mod pc equals datrf. For example, pc=4, Dealer=1, myplayer=3 gives datrf =
-        ' 5 Mod 4 = 1, so cards 1, 5, 9 and so on.
-        Dim datrf As Integer = pc - Dealer + myplayer - 1
-        Dim datr As Integer = 250
-        datrf = datrf Mod pc
-        If datrf < 0 Then datrf += pc
+        ' card whose i Mod pc equals LocalSlot. For example, pc=4, Dealer=1, myplayer=3 gives
+        ' LocalSlot = 5 Mod 4 = 1, so cards 1, 5, 9 and so on.
+        Dim LocalSlot As Integer = pc - Dealer + myplayer - 1
+        Dim animationTime As Integer = 250
+        LocalSlot = LocalSlot Mod pc
+        If LocalSlot < 0 Then LocalSlot += pc
         Dim hasacard As Integer = -1
         For i = 0 To Cards.Count - 1
             PlayersCards((i + Dealer + 1) Mod pc).Add(Cards(i))
-            If (i Mod pc) = datrf Then
+            If (i Mod pc) = LocalSlot Then
                 If GameSettings.ShowDealEffect Then
                     Game.DealCard(-1)
                     If GameSettings.PlaySounds Then My.Computer.Audio.Play(My.Resources.DM_CGS_40, AudioPlayMode.Background)
-                    Await Task.Delay(datr)
+                    Await Task.Delay(animationTime)
                 End If
                 Game.PlayerHand.Add(Cards(i))
                 ' hasacard holds the game index of whoever holds the three of clubs; -1 is the
@@ -647,16 +642,17 @@ Partial Friend Class President
                 Continue For
             End If
             ' This is the same recipient as above, turned into a game index. With pc=4, Dealer=1,
-            ' myplayer=3, card 0 goes to lobby 2 and itr = (1-3)+4 = 2, matching LobbyToGame(2).
-            Dim itr As Integer = ((i + Dealer) Mod pc) - myplayer
-            If itr < 0 Then itr += pc
+            ' myplayer=3, card 0 goes to lobby 2 and relative_position = (1-3)+4 = 2, matching
+            ' LobbyToGame(2).
+            Dim relative_position As Integer = ((i + Dealer) Mod pc) - myplayer
+            If relative_position < 0 Then relative_position += pc
             If GameSettings.ShowDealEffect Then
-                Game.DealCard(itr)
+                Game.DealCard(relative_position)
                 If GameSettings.PlaySounds Then My.Computer.Audio.Play(My.Resources.DM_CGS_40, AudioPlayMode.Background)
-                Await Task.Delay(datr)
+                Await Task.Delay(animationTime)
             End If
-            Game.OtherHands(itr) += 1
-            If IsBeginCard(Cards(i)) Then hasacard = itr
+            Game.OtherHands(relative_position) += 1
+            If IsBeginCard(Cards(i)) Then hasacard = relative_position
         Next
         ' The exchange only runs when the previous titles exist for the same player count. They
         ' are indexed by lobby order, so the seating must be unchanged.
@@ -819,7 +815,7 @@ Partial Friend Class President
             Game.Action2Enabled = True
             Game.Action1Text = "End game"
             Game.ShowTitle(GameSettings.TitleShowTime)
-            Await Task.Delay(GameSettings.TitleShowTime * 1)
+            Await Task.Delay(GameSettings.TitleShowTime)
             WinGame(OPI, Game.PlayerHand.Count)
         ElseIf fincount = 1 And Game.PlayerHand.Count = 0 Then
             ' The local player is out and one other hand remains; this converts its game index to
