@@ -67,11 +67,11 @@ Module PlayingDeck
 
         ' Suits run from 1 to 5, so the DisplayValue suit also gets Ace to King. Those 13 cards go
         ' to AllCards only.
-        Do While s <= 5
+        Do While s <= CardSuit.DisplayValue
 
             Dim v As Integer = 1
 
-            Do While v <= 13
+            Do While v <= CardValue.King
 
                 Dim NewCard As New PlayingCard With {
                     .Suit = s,
@@ -84,7 +84,7 @@ Module PlayingDeck
 
                 ' The same card object goes into both lists. With the default two jokers,
                 ' StandardDeck holds 54 cards and AllCards holds 67.
-                If s >= 1 And s <= 4 Then StandardDeck.Add(NewCard)
+                If s >= CardSuit.Spades And s <= CardSuit.Diamonds Then StandardDeck.Add(NewCard)
 
                 v = v + 1
 
